@@ -366,7 +366,7 @@ Public Class Search_Window
                     Continue For
                 End If
 
-                url = url.Replace("http://www.pdf-search.example:81/PDF/", "")
+                url = url.Replace("http://" & webServiceDomain & "/PDF/", "")
 
                 Dim aryURL As String() = Split(url, "/")
                 ' PDF/に続く、
@@ -403,7 +403,7 @@ Public Class Search_Window
 
             If list検索結果.Count > 0 Then
                 Dim blnSet = False
-                For Each str In Me._lstAutoCompleteText
+                For Each str As String In Me._lstAutoCompleteText
 
                     If str = Me.TextBox_SearchText.Text Then
                         blnSet = True
@@ -659,7 +659,7 @@ Public Class Search_Window
     Private Sub ダウンロード完了(sender As SkClasses.WPF.Net.DownLoad_SingleWindow, blnResult As Boolean, DownLoadData As SkClasses.WPF.Net.DownLoadData)
         Try
             RemoveHandler sender.ダウンロード完了, AddressOf ダウンロード完了
-            If IO.Path.GetExtension(DownLoadData.destPath) = "pdf" Then
+            If IO.Path.GetExtension(DownLoadData.destPath) = ".pdf" Then
                 skWPF.PDFWindowTitle = IO.Path.GetFileName(DownLoadData.destPath)
                 skWPF.PDFWindowSubTitle = " - 金入り設計書・発注図書検索閲覧"
                 skWPF.ShowWebPDF_Sub(DownLoadData.destPath, 1, "", skWPF.PDFWindowTitle)

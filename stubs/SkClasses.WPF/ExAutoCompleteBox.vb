@@ -18,10 +18,10 @@ Namespace Global.SkClasses.WPF.Windows.Controls
 
         Public Sub New()
             _popup.PlacementTarget = Me
-            AddHandler _list.MouseUp, Sub()
-                                          If _list.SelectedItem IsNot Nothing Then Text = _list.SelectedItem.ToString
-                                          _popup.IsOpen = False
-                                      End Sub
+            AddHandler _list.PreviewMouseUp, Sub()
+                                                 If _list.SelectedItem IsNot Nothing Then Text = _list.SelectedItem.ToString
+                                                 _popup.IsOpen = False
+                                             End Sub
         End Sub
 
         ''' <summary>部分一致</summary>

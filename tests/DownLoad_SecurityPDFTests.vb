@@ -26,6 +26,7 @@ Public Class DownLoad_SecurityPDFTests
             Assert.False(IO.File.Exists(downloaded))
         Finally
             Environment.SetEnvironmentVariable("PATH", path)
+            IO.Directory.Delete(folder, True)
         End Try
     End Sub
 

@@ -18,8 +18,12 @@ Namespace Global.SkClasses.WPF.Gakusyu
 
         Private Shared ReadOnly Serializer As New Xml.Serialization.XmlSerializer(GetType(List(Of ControlPropertyConfig)))
 
+        Private Shared Function FilePath(htName As String, key As String, folder As String, subName As String) As String
+            Return IO.Path.Combine(folder, htName & key & subName & ".xml")
+        End Function
+
         Private Shared Function ReadFile(htName As String, key As String, folder As String, subName As String) As List(Of ControlPropertyConfig)
-            Dim path = IO.Path.Combine(folder, htName & key & subName & ".xml")
+            Dim path = FilePath(htName, key, folder, subName)
             If Not IO.File.Exists(path) Then Return New List(Of ControlPropertyConfig)
             Using stream = IO.File.OpenRead(path)
                 Return DirectCast(Serializer.Deserialize(stream), List(Of ControlPropertyConfig))
@@ -94,7 +98,7 @@ Namespace Global.SkClasses.WPF.Gakusyu
         ''' <summary>この画面の値を学修ファイルに書く</summary>
         Public Sub SaveAfterLoad(htName As String, key As String, folder As String)
             IO.Directory.CreateDirectory(folder)
-            Using stream = IO.File.Create(IO.Path.Combine(folder, htName & key & ".xml"))
+            Using stream = IO.File.Create(FilePath(htName, key, folder, ""))
                 Serializer.Serialize(stream, configsorce.Where(Function(c) c.WindowName = htName AndAlso c.Key = key).ToList)
             End Using
         End Sub

@@ -293,7 +293,7 @@ Public Class Search_Window
             End If
 
 
-            Using reader As XmlReader = XmlReader.Create("http://" & webServiceDomain & "/WebService1.asmx/GetXmlDocument4?searchWord=" & Me.TextBox_SearchText.Text & "&haccyusya=" & spName県 & "&bukyoku=" & spName支所 & "&jimusyo=" & spName事務所 & "&tankatekiyoubi_start=" & datetime単価適用日from & "&tankatekiyoubi_end=" & datetime単価適用日toEnd & "&syanai=" & _社内)
+            Using reader As XmlReader = XmlReader.Create("http://" & webServiceDomain & "/WebService1.asmx/GetXmlDocument4?searchWord=" & Uri.EscapeDataString(Me.TextBox_SearchText.Text) & "&haccyusya=" & spName県 & "&bukyoku=" & spName支所 & "&jimusyo=" & spName事務所 & "&tankatekiyoubi_start=" & datetime単価適用日from & "&tankatekiyoubi_end=" & datetime単価適用日toEnd & "&syanai=" & _社内)
                 reader.ReadToFollowing("Row_PDFFile")
                 Dim row As New Row_PDFFile
                 Dim I As Integer = 0
@@ -566,7 +566,7 @@ Public Class Search_Window
         Dim maxidx As Integer = VisualTreeHelper.GetChildrenCount(reference)
 
         Dim stoper As Integer = 0
-        Do While stoper <= maxidx
+        Do While stoper < maxidx
             Dim childrenI = GetChildElement(Of T)(reference, stoper)
             If childrenI IsNot Nothing Then
                 result = childrenI
@@ -586,11 +586,11 @@ Public Class Search_Window
             Return DirectCast(child, T)
         End If
 
-        Dim result As DependencyObject = reference
+        Dim result As DependencyObject = Nothing
         Dim limit As Integer = VisualTreeHelper.GetChildrenCount(child)
 
         Dim stoper As Integer = 0
-        Do While stoper <= limit
+        Do While stoper < limit
             result = GetChildElement(Of T)(child, stoper)
             If result IsNot Nothing Then
                 Exit Do
@@ -901,48 +901,52 @@ Public Class Search_Window
     End Sub
 
     Private Sub ComboBox_発注者_部局_SelectionChanged(sender As Object, e As SelectionChangedEventArgs)
-        Dim list As New List(Of Row_Bukyoku)
-        list.Add(New Row_Bukyoku)
+        Try
+            Dim list As New List(Of Row_Bukyoku)
+            list.Add(New Row_Bukyoku)
 
-        '支所名を指定した場合は、支所に属する事務所
-        Dim str支所 As String = ""
-        If ComboBox_発注者_部局.SelectedItem Is Nothing Then
+            '支所名を指定した場合は、支所に属する事務所
+            Dim str支所 As String = ""
+            If ComboBox_発注者_部局.SelectedItem Is Nothing Then
 
-        Else
-            str支所 = ComboBox_発注者_部局.SelectedItem.部局名
-        End If
+            Else
+                str支所 = ComboBox_発注者_部局.SelectedItem.部局名
+            End If
 
 
-        Using reader As XmlReader = XmlReader.Create("http://" & webServiceDomain & "/WebService1.asmx/GetHaccyuusya_Bukyoku_Jimusyo?haccyuusya=" & Me.ComboBox_発注者.SelectedItem.Content & "&bukyoku=" & str支所)
-            reader.ReadToFollowing("Row_Bukyoku")
-            Dim row As New Row_Bukyoku
-            Do While (reader.Read())
-                Select Case reader.NodeType
-                    Case XmlNodeType.Element
-                        Select Case reader.LocalName
-                            Case "事務所名"
-                                row.事務所名 = reader.ReadString
-                        End Select
-                    Case XmlNodeType.EndElement
-                        If Not String.IsNullOrEmpty(row.事務所名) Then
-                            list.Add(row)
-                        End If
-                        row = New Row_Bukyoku
-                End Select
-            Loop
-        End Using
-        Me.ComboBox_発注者_事務所.ItemsSource = list
+            Using reader As XmlReader = XmlReader.Create("http://" & webServiceDomain & "/WebService1.asmx/GetHaccyuusya_Bukyoku_Jimusyo?haccyuusya=" & Me.ComboBox_発注者.SelectedItem.Content & "&bukyoku=" & str支所)
+                reader.ReadToFollowing("Row_Bukyoku")
+                Dim row As New Row_Bukyoku
+                Do While (reader.Read())
+                    Select Case reader.NodeType
+                        Case XmlNodeType.Element
+                            Select Case reader.LocalName
+                                Case "事務所名"
+                                    row.事務所名 = reader.ReadString
+                            End Select
+                        Case XmlNodeType.EndElement
+                            If Not String.IsNullOrEmpty(row.事務所名) Then
+                                list.Add(row)
+                            End If
+                            row = New Row_Bukyoku
+                    End Select
+                Loop
+            End Using
+            Me.ComboBox_発注者_事務所.ItemsSource = list
 
-        Me.ComboBox_発注者_事務所.SelectedValuePath = "事務所名"
-        Me.ComboBox_発注者_事務所.SelectedValue = _起動時発注者_レベル3
+            Me.ComboBox_発注者_事務所.SelectedValuePath = "事務所名"
+            Me.ComboBox_発注者_事務所.SelectedValue = _起動時発注者_レベル3
 
-        If list.Count > 1 Then
-            Me.ComboBox_発注者_事務所.Visibility = Windows.Visibility.Visible
-        Else
-            Me.ComboBox_発注者_事務所.Visibility = Windows.Visibility.Collapsed
-        End If
+            If list.Count > 1 Then
+                Me.ComboBox_発注者_事務所.Visibility = Windows.Visibility.Visible
+            Else
+                Me.ComboBox_発注者_事務所.Visibility = Windows.Visibility.Collapsed
+            End If
 
-        Me.UpdateCombobox単価適用日()
+            Me.UpdateCombobox単価適用日()
+        Catch ex As Exception
+            MessageBox.Show(ex.ToString)
+        End Try
 
     End Sub
 

@@ -5,7 +5,7 @@ Imports System.Windows.Input
 Imports System.Windows.Media
 Imports System.Xml
 Imports HK.Common
-Imports skClasses.WPF.Gakusyu
+Imports SkClasses.WPF.Gakusyu
 
 Public Class Search_Window
 
@@ -19,7 +19,7 @@ Public Class Search_Window
             Dim VMP As New H2Classes.ViewModel.ViewModel_Path
             _GakusyuPath = System.IO.Path.Combine(VMP.getOEM_Registry_Name_Folder(_prokubu), "ConfigData", "HK.Client")
 
-            Dim CCMan As New skClasses.WPF.Gakusyu.ControlConfigManager
+            Dim CCMan As New SkClasses.WPF.Gakusyu.ControlConfigManager
             Dim htName As String = If(String.IsNullOrEmpty(Me.Name), Me.GetType.Name, Me.Name)
             Dim strkey As String = ""
 
@@ -60,7 +60,7 @@ Public Class Search_Window
         Try
             Dim htName As String = If(String.IsNullOrEmpty(Me.Name), Me.GetType.Name, Me.Name)
             Dim strkey As String = ""
-            Dim cm As New skClasses.WPF.Gakusyu.ControlConfigManager
+            Dim cm As New SkClasses.WPF.Gakusyu.ControlConfigManager
 
             cm.configsorce = _ConfigSource
             cm.ConfigUpdate(htName, strkey, Me)

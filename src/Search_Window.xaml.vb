@@ -562,19 +562,18 @@ Public Class Search_Window
             Return DirectCast(reference, T)
         End If
 
-        Dim result As DependencyObject = Nothing
+        Dim result As T = Nothing
         Dim maxidx As Integer = VisualTreeHelper.GetChildrenCount(reference)
 
-        Dim stoper As Integer = 0
-        Do While stoper < maxidx
-            Dim childrenI = GetChildElement(Of T)(reference, stoper)
-            If childrenI IsNot Nothing Then
-                result = childrenI
+        Dim idx As Integer = 0
+        Do While idx < maxidx
+            result = GetChildElement(Of T)(reference, idx)
+            If result IsNot Nothing Then
                 Exit Do
             End If
-            stoper += 1
+            idx += 1
         Loop
-        Return DirectCast(result, T)
+        Return result
     End Function
     Private Shared Function GetChildElement(Of T As FrameworkElement)(ByVal reference As DependencyObject, ByVal childIdx As Integer) As T
         Dim child As DependencyObject = VisualTreeHelper.GetChild(reference, childIdx)
@@ -586,18 +585,18 @@ Public Class Search_Window
             Return DirectCast(child, T)
         End If
 
-        Dim result As DependencyObject = Nothing
+        Dim result As T = Nothing
         Dim limit As Integer = VisualTreeHelper.GetChildrenCount(child)
 
-        Dim stoper As Integer = 0
-        Do While stoper < limit
-            result = GetChildElement(Of T)(child, stoper)
+        Dim idx As Integer = 0
+        Do While idx < limit
+            result = GetChildElement(Of T)(child, idx)
             If result IsNot Nothing Then
                 Exit Do
             End If
-            stoper += 1
+            idx += 1
         Loop
-        Return DirectCast(result, T)
+        Return result
     End Function
 
 

@@ -545,14 +545,6 @@ Public Class Search_Window
             e.Row.Header = (e.Row.GetIndex + 1).ToString
             rowContainer(e.Row.GetIndex) = e.Row
 
-            Dim r As Row_PDFFile = TryCast(e.Row.DataContext, Row_PDFFile)
-            If Me.DataGrid1.Items.Count - 1 = e.Row.GetIndex Then
-                Try
-                Catch ex As Exception
-
-                End Try
-            End If
-
         Catch ex As Exception
             MessageBox.Show(ex.Message)
         End Try
@@ -611,9 +603,9 @@ Public Class Search_Window
             End If
 
             Dim Page As Integer = 1
-            Dim A As Integer
-            If Integer.TryParse(hyperlink.Tag, A) Then
-                Page = A
+            Dim tagPage As Integer
+            If Integer.TryParse(hyperlink.Tag, tagPage) Then
+                Page = tagPage
             End If
             DL_PDF.run(開く時URL, _destDirectory, Page, True)
 
@@ -790,9 +782,9 @@ Public Class Search_Window
                 Exit Sub
             End If
 
-            Dim list単価適用日__ = If(String.IsNullOrEmpty(row.単価適用日), _list単価適用日, _list単価適用日.Where(Function(u) row.date単価適用日 <= u.date単価適用日 Or String.IsNullOrEmpty(u.単価適用日)))
+            Dim list単価適用日_終了 = If(String.IsNullOrEmpty(row.単価適用日), _list単価適用日, _list単価適用日.Where(Function(u) row.date単価適用日 <= u.date単価適用日 Or String.IsNullOrEmpty(u.単価適用日)))
 
-            Me.ComboBox_単価適用日_終了.ItemsSource = list単価適用日__
+            Me.ComboBox_単価適用日_終了.ItemsSource = list単価適用日_終了
         Catch ex As Exception
             MessageBox.Show(ex.ToString)
         End Try
@@ -870,7 +862,7 @@ Public Class Search_Window
                                 If str.StartsWith("http://") Then
                                     Dim label As New Label
                                     Dim fileName = IO.Path.GetFileName(str)
-                                    Dim Run As New Documents.Run(IO.Path.GetFileName(str))
+                                    Dim Run As New Documents.Run(fileName)
                                     Run.FontSize = 13
                                     Dim Hyperlink As New Hyperlink(Run)
                                     AddHandler Hyperlink.Click, AddressOf Hyperlink_その他の資料_Click

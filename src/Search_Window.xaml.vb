@@ -40,9 +40,9 @@ Public Class Search_Window
 
             '****************************************************************************************
             'AutocompleteSource
-            Dim rokudTextStr As String = CCMan.GetConfigDataValue(htName, strkey, "AutoCompleteBox", "TextList", "")
-            If Not String.IsNullOrEmpty(rokudTextStr) Then
-                Dim TextArr = Split(rokudTextStr, "[区切り]")
+            Dim loadedTextStr As String = CCMan.GetConfigDataValue(htName, strkey, "AutoCompleteBox", "TextList", "")
+            If Not String.IsNullOrEmpty(loadedTextStr) Then
+                Dim TextArr = Split(loadedTextStr, "[区切り]")
                 Me._lstAutoCompleteText = TextArr.ToList
                 TextBox_SearchText.ItemsSource = _lstAutoCompleteText
             End If
